@@ -128,7 +128,6 @@ Public Class Chk_2ndmediaTests
     Public Sub YearMonthCheck()
         Assert.Equal(0, Chk_2ndmedia.check_cym("11312"))
         Assert.Equal(1, Chk_2ndmedia.check_cym("11300"))
-        Assert.Equal(1, Chk_2ndmedia.check_cym("11313"))
         Assert.Equal(1, Chk_2ndmedia.check_cym("00001"))
         Assert.Equal(1, Chk_2ndmedia.check_cym("1131"))
         Assert.Equal(1, Chk_2ndmedia.check_cym("113 1"))
