@@ -169,7 +169,8 @@ Public Class Chk_2ndmedia
             '所得給付金額
             s_tmp = ""
             s_tmp = str200.Substring(68, 14).Trim
-            Dim int_pay As Int64 = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+            ' A blank or non-numeric amount is taken as -1, so it gets the field's message.
+            Dim int_pay As Int64 = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
             If s_tmp = "" Or int_pay < 0 Then
                 err_tmp = "所得給付金額空白或小於0(69-82),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -179,7 +180,7 @@ Public Class Chk_2ndmedia
             '扣繳補充保費金額
             s_tmp = ""
             s_tmp = str200.Substring(82, 10).Trim
-            Dim int_supp As Int64 = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+            Dim int_supp As Int64 = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
             If s_tmp = "" Or int_supp < 0 Then
                 err_tmp = "扣繳補充保費金額空白或小於0(83-92),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -202,7 +203,7 @@ Public Class Chk_2ndmedia
                 '扣費當月投保金額
                 s_tmp = ""
                 s_tmp = str200.Substring(101, 6).Trim
-                Dim int_insu As Int64 = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+                Dim int_insu As Int64 = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
                 If s_tmp = "" Or int_insu < 0 Then
                     err_tmp = "扣費當月投保金額空白或小於0(102-107),"
                     If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -212,7 +213,7 @@ Public Class Chk_2ndmedia
                 '同年度累計獎金金額
                 s_tmp = ""
                 s_tmp = str200.Substring(107, 10).Trim
-                Dim int_acc As Int64 = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+                Dim int_acc As Int64 = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
                 If s_tmp = "" Or int_acc < 0 Then
                     err_tmp = "同年度累計獎金金額空白或小於0(108-117),"
                     If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -223,7 +224,7 @@ Public Class Chk_2ndmedia
                 '扣取時可扣抵稅額
                 s_tmp = ""
                 s_tmp = str200.Substring(92, 10).Trim
-                Dim int_credit_tax As Int64 = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+                Dim int_credit_tax As Int64 = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
                 If s_tmp = "" Or int_credit_tax < 0 Then
                     err_tmp = "扣取時可扣抵稅額空白或小於0(93-102),"
                     If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -233,7 +234,7 @@ Public Class Chk_2ndmedia
                 '年度確定可扣抵稅額
                 s_tmp = ""
                 s_tmp = str200.Substring(102, 10).Trim
-                Dim int_credit_yr As Int64 = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+                Dim int_credit_yr As Int64 = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
                 If s_tmp = "" Or int_credit_yr < 0 Then
                     err_tmp = "年度確定可扣抵稅額空白或小於0(103-112),"
                     If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -243,7 +244,7 @@ Public Class Chk_2ndmedia
                 '已列入投保金額計算保險費之股利金額
                 s_tmp = ""
                 s_tmp = str200.Substring(112, 10).Trim
-                Dim int_div As Int64 = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+                Dim int_div As Int64 = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
                 If s_tmp = "" Or int_div < 0 Then
                     err_tmp = "已列入投保金額計算保險費之股利金額空白或小於0(113-122),"
                     If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -312,7 +313,8 @@ Public Class Chk_2ndmedia
             '"給付總筆數"
             s_tmp = ""
             s_tmp = str200.Substring(11, 9).Trim
-            Dim int_cnt As Decimal = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+            ' As in the detail record, a blank or non-numeric count or total is taken as -1.
+            Dim int_cnt As Decimal = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
             If s_tmp = "" Or int_cnt < 0 Then
                 err_tmp = "申報總筆數空白或小於0(12-20),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -322,7 +324,7 @@ Public Class Chk_2ndmedia
             '"所得給付總額"
             s_tmp = ""
             s_tmp = str200.Substring(20, 20).Trim
-            int_cnt = If(s_tmp = "", 0, Convert.ToDecimal(s_tmp))
+            int_cnt = If(Decimal.TryParse(s_tmp, Nothing), Convert.ToDecimal(s_tmp), -1)
             If s_tmp = "" Or int_cnt < 0 Then
                 err_tmp = "所得給付總額空白或小於0(21-40),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
@@ -332,7 +334,7 @@ Public Class Chk_2ndmedia
             '扣繳補充保費總額
             s_tmp = ""
             s_tmp = str200.Substring(40, 16).Trim
-            int_cnt = If(s_tmp = "", 0, Convert.ToInt64(s_tmp))
+            int_cnt = If(Int64.TryParse(s_tmp, Nothing), Convert.ToInt64(s_tmp), -1)
             If s_tmp = "" Or int_cnt < 0 Then
                 err_tmp = "扣繳補充保費總額空白或小於0(41-56),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then

@@ -78,12 +78,16 @@ Public Class Chk_2ndmediaTests
     End Sub
 
     <Fact>
-    Public Sub BlankOrNegativeAmountIsReported()
+    Public Sub BlankNegativeOrNonNumericAmountIsReported()
         Dim err As String = ""
         Assert.Equal(1, Check(Detail62(69, New String(" "c, 14)), err))
         Assert.Equal("所得給付金額空白或小於0(69-82),", err)
         Assert.Equal(1, Check(Detail62(83, "       -10"), err))
         Assert.Equal("扣繳補充保費金額空白或小於0(83-92),", err)
+        Assert.Equal(1, Check(Detail62(69, "     3,000,000"), err))
+        Assert.Equal("所得給付金額空白或小於0(69-82),", err)
+        Assert.Equal(1, Check(Trailer(21, "0000000000003000000X"), err))
+        Assert.Equal("所得給付總額空白或小於0(21-40),", err)
     End Sub
 
     <Fact>
