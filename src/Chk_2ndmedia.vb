@@ -30,14 +30,14 @@ Public Class Chk_2ndmedia
         s_tmp = str200.Substring(0, 1)
         ' 1 is the header, 2 a detail record and 3 the trailer. Any other value only logs this
         ' error, and none of the branches below run.
-        If CStr(s_tmp(0)) <> "1" And CStr(s_tmp(0)) <> "2" And CStr(s_tmp(0)) <> "3" Then
+        If s_tmp(0) <> "1" And s_tmp(0) <> "2" And s_tmp(0) <> "3" Then
             err_tmp = String.Format("資料識別碼錯誤(1-1),", s_tmp)
             If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                 err_out += err_tmp
             End If
         End If
 
-        If CStr(s_tmp(0)) = "1" Then
+        If s_tmp(0) = "1" Then
             '申報單位統一編號
             s_tmp = ""
             s_tmp = str200.Substring(1, 8).Trim
@@ -104,7 +104,7 @@ Public Class Chk_2ndmedia
                     err_out += err_tmp
                 End If
             End If
-        ElseIf CStr(s_tmp(0)) = "2" Then
+        ElseIf s_tmp(0) = "2" Then
             '收件單位之機構代號
             s_tmp = ""
             s_tmp = str200.Substring(1, 8).Trim
@@ -129,7 +129,7 @@ Public Class Chk_2ndmedia
             '資料處理方式代碼
             s_tmp = ""
             s_tmp = str200.Substring(20, 1).Trim
-            If Trim(s_tmp) = "" OrElse (CStr(s_tmp(0)) <> "R" And CStr(s_tmp(0)) <> "I") Then
+            If Trim(s_tmp) = "" OrElse (s_tmp(0) <> "R" And s_tmp(0) <> "I") Then
                 err_tmp = "資料處理方式代碼錯誤(21-21),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -263,7 +263,7 @@ Public Class Chk_2ndmedia
                 '股利註記
                 s_tmp = ""
                 s_tmp = str200.Substring(129, 1)
-                If CStr(s_tmp) <> "1" And CStr(s_tmp) <> "2" And CStr(s_tmp) <> "3" Then
+                If s_tmp <> "1" And s_tmp <> "2" And s_tmp <> "3" Then
                     err_tmp = "股利註記錯誤(130-130),"
                     If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                         err_out += err_tmp
@@ -274,7 +274,7 @@ Public Class Chk_2ndmedia
             s_tmp = ""
             s_tmp = str200.Substring(132, 1).Trim
             ' A blank flag is allowed. Otherwise only T is accepted.
-            If Trim(s_tmp) <> "" And (CStr(s_tmp) <> "T") Then
+            If Trim(s_tmp) <> "" And (s_tmp <> "T") Then
                 err_tmp = "信託註記錯誤(133-133),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -289,7 +289,7 @@ Public Class Chk_2ndmedia
                     err_out += err_tmp
                 End If
             End If
-        ElseIf CStr(s_tmp(0)) = "3" Then
+        ElseIf s_tmp(0) = "3" Then
             '"保險單位代號"
             s_tmp = ""
             s_tmp = str200.Substring(1, 8)
@@ -550,7 +550,7 @@ Public Class Chk_2ndmedia
             ' When the seventh digit is 7 its weighted product is 28, whose digits sum to 10. This
             ' retry counts that pair as 1 instead, so the sum drops by 9. In effect a number with
             ' a 7 there passes when the first sum ends in 0 or 9.
-            If CStr(ban(6)) = "7" Then
+            If ban(6) = "7" Then
                 '當第七位等於7時因可能發生餘數9，故多加一個檢核
                 k = CInt((r4 + b4) / 10)
                 sum = b1 + b2 + a1 + b3 + a2 + a3 + a4 + k + r1 + r2 + r3
@@ -569,7 +569,6 @@ Public Class Chk_2ndmedia
     ''' </summary>
     Public Shared Function check_unit_id(ByVal unit_id As String) As Integer
         Dim sum As Integer, checksum As Integer
-        Dim tmp As Integer
 
         If unit_id.Length <> 9 Then Return 1
         sum = (AscW(unit_id(0)) - 48 + AscW(unit_id(1)) - 48 + AscW(unit_id(2)) - 48 + AscW(unit_id(3)) - 48 + _
@@ -579,8 +578,7 @@ Public Class Chk_2ndmedia
         Else
             checksum = 10 - sum
         End If
-        tmp = AscW(unit_id(8))
-        If checksum = CInt(tmp - 48) Then ' 0 == 48
+        If checksum = AscW(unit_id(8)) - 48 Then
             Return 0
         Else
             Return 1
