@@ -89,7 +89,7 @@ Public Class Chk_2ndmedia
             s_tmp = ""
             s_tmp = str200.Substring(28, 8).Trim
             ' This field may be left blank. It is checked only when it holds something.
-            If Trim(s_tmp) <> "" And check_ban(s_tmp) <> 0 Then
+            If s_tmp <> "" And check_ban(s_tmp) <> 0 Then
                 err_tmp = "總機構統編編碼邏輯錯誤(29-36),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -98,7 +98,7 @@ Public Class Chk_2ndmedia
             '扣費義務人名稱
             s_tmp = ""
             s_tmp = str200.Substring(66, 50).Trim
-            If Trim(s_tmp) = "" Then
+            If s_tmp = "" Then
                 err_tmp = "扣費義務人名稱空白(67-116)"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -129,7 +129,7 @@ Public Class Chk_2ndmedia
             '資料處理方式代碼
             s_tmp = ""
             s_tmp = str200.Substring(20, 1).Trim
-            If Trim(s_tmp) = "" OrElse (s_tmp(0) <> "R" And s_tmp(0) <> "I") Then
+            If s_tmp = "" OrElse (s_tmp(0) <> "R" And s_tmp(0) <> "I") Then
                 err_tmp = "資料處理方式代碼錯誤(21-21),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -160,7 +160,7 @@ Public Class Chk_2ndmedia
             '申報編號
             s_tmp = ""
             s_tmp = str200.Substring(38, 30).Trim
-            If Trim(s_tmp) = "" Then
+            If s_tmp = "" Then
                 err_tmp = "申報編號不能為空白(39-68),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -274,7 +274,7 @@ Public Class Chk_2ndmedia
             s_tmp = ""
             s_tmp = str200.Substring(132, 1).Trim
             ' A blank flag is allowed. Otherwise only T is accepted.
-            If Trim(s_tmp) <> "" And (s_tmp <> "T") Then
+            If s_tmp <> "" And (s_tmp <> "T") Then
                 err_tmp = "信託註記錯誤(133-133),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -283,7 +283,7 @@ Public Class Chk_2ndmedia
             '所得人姓名
             s_tmp = ""
             s_tmp = str200.Substring(133, 50).Trim
-            If Trim(s_tmp) = "" Then
+            If s_tmp = "" Then
                 err_tmp = "所得人姓名空白(134-183)"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -344,7 +344,7 @@ Public Class Chk_2ndmedia
             '."聯絡人電話"
             s_tmp = ""
             s_tmp = str200.Substring(56, 15).Trim
-            If Trim(s_tmp) = "" Then
+            If s_tmp = "" Then
                 err_tmp = "聯絡電話空白(57-71),"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
@@ -353,7 +353,7 @@ Public Class Chk_2ndmedia
             '."聯絡人姓名"
             s_tmp = ""
             s_tmp = str200.Substring(71, 50).Trim
-            If Trim(s_tmp) = "" Then
+            If s_tmp = "" Then
                 err_tmp = "聯絡人姓名空白(72-121)"
                 If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                     err_out += err_tmp
