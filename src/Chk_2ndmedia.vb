@@ -31,7 +31,7 @@ Public Class Chk_2ndmedia
         ' 1 is the header, 2 a detail record and 3 the trailer. Any other value only logs this
         ' error, and none of the branches below run.
         If s_tmp(0) <> "1" And s_tmp(0) <> "2" And s_tmp(0) <> "3" Then
-            err_tmp = String.Format("資料識別碼錯誤(1-1),", s_tmp)
+            err_tmp = "資料識別碼錯誤(1-1),"
             If (err_out.Length + err_tmp.Length + 1) < ERR_LEN Then
                 err_out += err_tmp
             End If
