@@ -488,7 +488,7 @@ Public Class Chk_2ndmedia
         Dim y, m, d As Integer, out As Int64
 
         If cdate_str.Length <> CDATE_LENGTH Then Return 1
-        For i As Integer = 0 To 6
+        For i As Integer = 0 To CDATE_LENGTH - 1
             If cdate_str(i) < "0" Or cdate_str(i) > "9" Then Return 1
         Next
 
