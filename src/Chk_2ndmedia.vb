@@ -503,7 +503,7 @@ Public Class Chk_2ndmedia
         Else
             max_mon_day(2) = 28
         End If
-        m = CInt((out / 100) Mod 100)
+        m = CInt((out \ 100) Mod 100)
         d = CInt(out Mod 100)
         If y <= 0 OrElse m < 1 OrElse m > 12 OrElse d < 1 _
            OrElse d > max_mon_day(m) Then
@@ -552,7 +552,7 @@ Public Class Chk_2ndmedia
             ' a 7 there passes when the first sum ends in 0 or 9.
             If ban(6) = "7" Then
                 '當第七位等於7時因可能發生餘數9，故多加一個檢核
-                k = CInt((r4 + b4) / 10)
+                k = (r4 + b4) \ 10
                 sum = b1 + b2 + a1 + b3 + a2 + a3 + a4 + k + r1 + r2 + r3
                 If sum Mod 10 = 0 Then
                     Return 0
