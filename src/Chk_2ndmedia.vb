@@ -377,7 +377,7 @@ Public Class Chk_2ndmedia
     ''' be a multiple of 10.
     ''' </summary>
     Public Shared Function l_id_check(ByVal id As String) As Integer
-        Dim t_array() As Integer = {10, 11, 12, 13, 14, 15, 16, 17, 34, 18, _
+        Dim letter_codes() As Integer = {10, 11, 12, 13, 14, 15, 16, 17, 34, 18, _
                                     19, 20, 21, 22, 35, 23, 24, 25, 26, 27, _
                                     28, 29, 32, 30, 31, 33}
         Dim cnt As Integer
@@ -395,8 +395,8 @@ Public Class Chk_2ndmedia
         ' The table is indexed only after the first letter is known to be A-Z, which keeps AscW-65
         ' within 0..25.
         If isWrong = 0 Then
-            cnt = cnt + t_array(AscW(id(0)) - 65) \ 10
-            cnt = cnt + (t_array(AscW(id(0)) - 65) Mod 10) * 9
+            cnt = cnt + letter_codes(AscW(id(0)) - 65) \ 10
+            cnt = cnt + (letter_codes(AscW(id(0)) - 65) Mod 10) * 9
             For i As Integer = 1 To 9
                 If id(i) > "9" Or id(i) < "0" Then
                     isWrong = 1
@@ -420,7 +420,7 @@ Public Class Chk_2ndmedia
     ''' the units digit of that letter's table code counts, at weight 8.
     ''' </summary>
     Public Shared Function f_id_check(ByVal id As String) As Integer
-        Dim t_array() As Integer = {10, 11, 12, 13, 14, 15, 16, 17, 34, 18, _
+        Dim letter_codes() As Integer = {10, 11, 12, 13, 14, 15, 16, 17, 34, 18, _
                                     19, 20, 21, 22, 35, 23, 24, 25, 26, 27, _
                                     28, 29, 32, 30, 31, 33}
         Dim cnt As Integer
@@ -436,9 +436,9 @@ Public Class Chk_2ndmedia
             isWrong = 1
         End If
         If isWrong = 0 Then
-            cnt = cnt + t_array(AscW(id(0)) - 65) \ 10
-            cnt = cnt + (t_array(AscW(id(0)) - 65) Mod 10) * 9
-            cnt = cnt + (t_array(AscW(id(1)) - 65) Mod 10) * 8
+            cnt = cnt + letter_codes(AscW(id(0)) - 65) \ 10
+            cnt = cnt + (letter_codes(AscW(id(0)) - 65) Mod 10) * 9
+            cnt = cnt + (letter_codes(AscW(id(1)) - 65) Mod 10) * 8
             For i As Integer = 2 To 9
                 If id(i) > "9" OrElse id(i) < "0" Then
                     isWrong = 1
