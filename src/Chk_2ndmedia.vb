@@ -290,7 +290,7 @@ Public Class Chk_2ndmedia
                 End If
             End If
         ElseIf s_tmp(0) = "3" Then
-            '"保險單位代號"
+            '保險單位代號
             s_tmp = ""
             s_tmp = str200.Substring(1, 8)
             If check_ban(s_tmp) <> 0 Then
@@ -299,7 +299,7 @@ Public Class Chk_2ndmedia
                     err_out += err_tmp
                 End If
             End If
-            '"所得類別代號"
+            '所得類別代號
             s_tmp = ""
             s_tmp = str200.Substring(9, 2)
             Select Case s_tmp
@@ -310,7 +310,7 @@ Public Class Chk_2ndmedia
                         err_out += err_tmp
                     End If
             End Select
-            '"給付總筆數"
+            '給付總筆數
             s_tmp = ""
             s_tmp = str200.Substring(11, 9).Trim
             ' As in the detail record, a blank or non-numeric count or total is taken as -1.
@@ -321,7 +321,7 @@ Public Class Chk_2ndmedia
                     err_out += err_tmp
                 End If
             End If
-            '"所得給付總額"
+            '所得給付總額
             s_tmp = ""
             s_tmp = str200.Substring(20, 20).Trim
             int_cnt = If(Decimal.TryParse(s_tmp, Nothing), Convert.ToDecimal(s_tmp), -1)
@@ -341,7 +341,7 @@ Public Class Chk_2ndmedia
                     err_out += err_tmp
                 End If
             End If
-            '."聯絡人電話"
+            '聯絡人電話
             s_tmp = ""
             s_tmp = str200.Substring(56, 15).Trim
             If s_tmp = "" Then
@@ -350,7 +350,7 @@ Public Class Chk_2ndmedia
                     err_out += err_tmp
                 End If
             End If
-            '."聯絡人姓名"
+            '聯絡人姓名
             s_tmp = ""
             s_tmp = str200.Substring(71, 50).Trim
             If s_tmp = "" Then
